@@ -76,7 +76,7 @@ Partial Public Class Form1
                                 For Each Filename In System.IO.Directory.GetFiles(ProgramDirectory & "\Data")
                                     If Not System.IO.Path.GetFileName(Filename) = "settings.sup" Then
                                         Dim NewFilename As String = WorkingDirectory & "\" &
-                                            Filename.Substring(Filename.LastIndexOf("\"c) + 1)
+                                            Filename.Substring(Filename.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)
                                         ' Overwrite is on, so the Data file replaces the working
                                         ' copy.
                                         System.IO.File.Copy(Filename, NewFilename, True)
@@ -351,31 +351,32 @@ Partial Public Class Form1
     ''' </summary>
     Private Function CompressX(Uncompressed(,) As Double, XCompressionFactor As Byte) As Double(,)
         Dim i, K, L, CompressedSize As Int32
+        Dim Compressed(,) As Double
 
         CompressedSize = CType(Math.Round(Uncompressed.GetUpperBound(1) / XCompressionFactor + 0.5), Int32)
-        ReDim CompressX(0 To CompressedSize - 1, 0 To Uncompressed.GetUpperBound(0))
+        ReDim Compressed(0 To CompressedSize - 1, 0 To Uncompressed.GetUpperBound(0))
 
         Try
             For i = 0 To Uncompressed.GetUpperBound(0)
                 'Copy every Mth element (M = CompressionFactor), consider maxima
                 For K = 0 To CompressedSize - 2
                     'Take every Mth element in first data row
-                    CompressX(K, i) = Uncompressed(i, XCompressionFactor * K)
+                    Compressed(K, i) = Uncompressed(i, XCompressionFactor * K)
 
                     'Now compare to next M points, only copy maximum values
                     For L = 1 To XCompressionFactor - 1
-                        If Uncompressed(i, XCompressionFactor * K + L) > CompressX(K, i) Then
-                            CompressX(K, i) = Uncompressed(i, XCompressionFactor * K + L)
+                        If Uncompressed(i, XCompressionFactor * K + L) > Compressed(K, i) Then
+                            Compressed(K, i) = Uncompressed(i, XCompressionFactor * K + L)
                         End If
                     Next
                 Next
                 'Take last point from uncompressed array
-                CompressX(CompressedSize - 1, i) = Uncompressed(i, (CompressedSize - 1) * XCompressionFactor - 1)
+                Compressed(CompressedSize - 1, i) = Uncompressed(i, (CompressedSize - 1) * XCompressionFactor - 1)
 
-                If CompressX.GetUpperBound(0) > (CompressedSize - 1) * XCompressionFactor Then
-                    For L = (CompressedSize - 1) * XCompressionFactor + 1 To CompressX.GetUpperBound(0)
-                        If Uncompressed(i, L) > CompressX(CompressedSize - 1, i) Then
-                            CompressX(CompressedSize - 1, i) = Uncompressed(i, L)
+                If Compressed.GetUpperBound(0) > (CompressedSize - 1) * XCompressionFactor Then
+                    For L = (CompressedSize - 1) * XCompressionFactor + 1 To Compressed.GetUpperBound(0)
+                        If Uncompressed(i, L) > Compressed(CompressedSize - 1, i) Then
+                            Compressed(CompressedSize - 1, i) = Uncompressed(i, L)
                         End If
                     Next
                 End If
@@ -384,7 +385,7 @@ Partial Public Class Form1
             MessageBox.Show("Error in curve compression", Text, MessageBoxButtons.OK,
                 MessageBoxIcon.Stop)
         End Try
-
+        Return Compressed
     End Function
 
     Private Function Assemble(ValueArray() As Double, Factor As Double) As String

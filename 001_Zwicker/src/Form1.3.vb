@@ -312,8 +312,8 @@ Partial Public Class Form1
             End Try
         End With
 
-        ' Keeps the text after the last backslash; a path without one is used whole.
-        Dim i() As String = m_sourcePath.Split("\"c)
+        ' Keeps the text after the last directory separator; a path without one is used whole.
+        Dim i() As String = m_sourcePath.Split(Path.DirectorySeparatorChar)
         m_nameOfFile = i(i.Length - 1)
         m_sampleRateFilterBank = Convert.ToDouble(TextBox4.Text)
         m_fileLength = Convert.ToDouble(TextBox12.Text)
@@ -660,7 +660,7 @@ Partial Public Class Form1
         If ofn.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Dim fname As String = ofn.FileName
             ' Remembered as the starting folder for the next save dialog.
-            SaveDirectory = ofn.FileName.Remove(ofn.FileName.LastIndexOf("\"c))
+            SaveDirectory = ofn.FileName.Remove(ofn.FileName.LastIndexOf(Path.DirectorySeparatorChar))
 
             ' open file
             FileOpen(1, fname, OpenMode.Output)

@@ -48,10 +48,10 @@ Partial Public Class Form1
                 Directory.CreateDirectory(WorkingDirectory)
                 SourceFiles = Directory.GetFiles(ProgramDirectory + "\Data")
                 For Each tmpFile As String In SourceFiles
-                    ' Substring from LastIndexOf keeps the leading backslash. For example,
+                    ' Substring from LastIndexOf keeps the leading separator. For example,
                     ' "...\Data\a.txt" becomes WorkingDirectory & "\a.txt". The folder was just
                     ' created, so copying without overwrite cannot collide here.
-                    DestFile = WorkingDirectory & tmpFile.Substring(tmpFile.LastIndexOf("\"c))
+                    DestFile = WorkingDirectory & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar))
                     File.Copy(tmpFile, DestFile)
                 Next
 
@@ -61,7 +61,7 @@ Partial Public Class Form1
                     SourceFiles = Directory.GetFiles(ProgramDirectory + "\Data\Setups")
                     Directory.CreateDirectory(WorkingDirectory + "\Setups")
                     For Each tmpFile As String In SourceFiles
-                        DestFile = WorkingDirectory & "\Setups" & tmpFile.Substring(tmpFile.LastIndexOf("\"c))
+                        DestFile = WorkingDirectory & "\Setups" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar))
                         File.Copy(tmpFile, DestFile)
                     Next
                 End If
@@ -69,7 +69,7 @@ Partial Public Class Form1
                     SourceFiles = Directory.GetFiles(ProgramDirectory + "\Data\Profiles")
                     Directory.CreateDirectory(WorkingDirectory + "\Profiles")
                     For Each tmpFile As String In SourceFiles
-                        DestFile = WorkingDirectory & "\Profiles" & tmpFile.Substring(tmpFile.LastIndexOf("\"c))
+                        DestFile = WorkingDirectory & "\Profiles" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar))
                         File.Copy(tmpFile, DestFile)
                     Next
                 End If
@@ -96,17 +96,17 @@ Partial Public Class Form1
                 ' records the current version.
                 If MessageBox.Show("Old version of working directory detected. Do you want to update (recommended)?", "Zwicker Loudness", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                     For Each tmpFile As String In Directory.GetFiles(ProgramDirectory + "\Data")
-                        DestFile = WorkingDirectory & "\" & tmpFile.Substring(tmpFile.LastIndexOf("\"c) + 1)
+                        DestFile = WorkingDirectory & "\" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar) + 1)
                         File.Copy(tmpFile, DestFile, True)
                     Next
 
                     For Each tmpFile As String In Directory.GetFiles(ProgramDirectory + "\Data\Setups")
-                        DestFile = WorkingDirectory & "\Setups\" & tmpFile.Substring(tmpFile.LastIndexOf("\"c) + 1)
+                        DestFile = WorkingDirectory & "\Setups\" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar) + 1)
                         File.Copy(tmpFile, DestFile, True)
                     Next
 
                     For Each tmpFile As String In Directory.GetFiles(ProgramDirectory + "\Data\Profiles")
-                        DestFile = WorkingDirectory & "\Profiles\" & tmpFile.Substring(tmpFile.LastIndexOf("\"c) + 1)
+                        DestFile = WorkingDirectory & "\Profiles\" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar) + 1)
                         File.Copy(tmpFile, DestFile, True)
                     Next
 
@@ -117,7 +117,7 @@ Partial Public Class Form1
                     ' The version file is not rewritten, so the question comes back at the next
                     ' start.
                     For Each tmpFile As String In Directory.GetFiles(ProgramDirectory + "\Data")
-                        DestFile = WorkingDirectory & "\" & tmpFile.Substring(tmpFile.LastIndexOf("\"c) + 1)
+                        DestFile = WorkingDirectory & "\" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar) + 1)
                         If Not File.Exists(DestFile) Then
                             File.Copy(tmpFile, DestFile)
                         End If
@@ -326,7 +326,7 @@ Partial Public Class Form1
             If .ShowDialog = DialogResult.OK Then
                 TextBox3.Text = .FileName
                 ' The folder of the chosen file is kept, so the next dialog opens there.
-                SignalDirectory = .FileName.Remove(.FileName.LastIndexOf("\"c))
+                SignalDirectory = .FileName.Remove(.FileName.LastIndexOf(Path.DirectorySeparatorChar))
                 With WaveReader
                     Try
                         .OpenFile(OpenFileDialog1.FileName)
@@ -463,6 +463,12 @@ Partial Public Class Form1
             End Get
         End Property
 
+        Default ReadOnly Property Item(ByVal index As Integer) As Double
+            Get
+                Return m_ResultLoudness(index)
+            End Get
+        End Property
+
         Property ResultLoudness() As Double()
             Get
                 Return m_ResultLoudness
@@ -523,6 +529,12 @@ Partial Public Class Form1
                 Else
                     Return Double.NaN
                 End If
+            End Get
+        End Property
+
+        Default ReadOnly Property Item(ByVal Index1 As Object, ByVal Index2 As Object) As Double
+            Get
+                Return SpecificLoudness(Index1, Index2)
             End Get
         End Property
     End Class

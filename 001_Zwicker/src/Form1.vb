@@ -39,8 +39,6 @@ Partial Public Class Form1
 
     Private WithEvents Measurebox As Measuring
 
-    Private WithEvents radioButton_free As System.Windows.Forms.RadioButton
-
     Friend WithEvents NumericUpDown3 As System.Windows.Forms.NumericUpDown
 
     Friend WithEvents Button1 As System.Windows.Forms.Button
