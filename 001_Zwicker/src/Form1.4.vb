@@ -123,6 +123,9 @@ Partial Public Class Form1
                         End If
                     Next
                 End If
+            Else
+                ' The working folder is current: offer to restore files modified in it.
+                CheckFileIntegrity()
             End If
         End If
         ' If the analyzer connection fails, the form closes without ever being shown.

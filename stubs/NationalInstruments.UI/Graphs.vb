@@ -78,9 +78,11 @@ Namespace Global.NationalInstruments.UI.WindowsForms
                 g.DrawString(maxText, Font, brush, area.Left - g.MeasureString(maxText, Font).Width, area.Top)
                 Dim minText As String = yRange.Minimum.ToString("G4")
                 g.DrawString(minText, Font, brush, area.Left - g.MeasureString(minText, Font).Width, area.Bottom - Font.Height)
-                Using vertical As New StringFormat(StringFormatFlags.DirectionVertical)
-                    g.DrawString(yCaption, Font, brush, 2, area.Top + area.Height \ 4, vertical)
-                End Using
+                Dim state As GraphicsState = g.Save()
+                g.TranslateTransform(2, area.Top + area.Height \ 2 + g.MeasureString(yCaption, Font).Width / 2)
+                g.RotateTransform(-90)
+                g.DrawString(yCaption, Font, brush, 0, 0)
+                g.Restore(state)
             End Using
             g.DrawRectangle(Pens.Gray, area)
         End Sub

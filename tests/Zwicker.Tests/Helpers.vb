@@ -30,9 +30,9 @@ Friend NotInheritable Class Dialogs
     End Sub
 
     Private Sub Poll_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Poll.Tick
-        Open.RemoveAll(Function(f) Not f.Visible)
         For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible AndAlso Not Open.Contains(f)).ToList()
             Open.Add(dialog)
+            AddHandler dialog.VisibleChanged, Sub() If Not dialog.Visible Then Open.Remove(dialog)
             Dim message As FieldInfo = dialog.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
             Seen.Add(If(message Is Nothing, dialog.Text, CStr(message.GetValue(dialog))))
             Dim answer As String = If(Answers.Count > 0, Answers.Dequeue(), Nothing)

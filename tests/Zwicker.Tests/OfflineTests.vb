@@ -52,4 +52,96 @@ Public Class OfflineTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ChoosingWithAutomaticStartCalculatesAtOnce()
+        Using dialogs As New Dialogs()
+            Dim form As Form = Start(NewPath())
+            Control(Of CheckBox)(form, "StartAutomaticallyCheckBox").Checked = True
+            dialogs.Add(WriteWav(48000, 16, 1.0, 0.1))
+            Click(form, "Button4")
+            Assert.Equal(80.0, Number(form, "TextBox13"), 0)
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheCurveSwitchesBetweenSoneAndPhon()
+        Using dialogs As New Dialogs()
+            Dim form As Form = Start(NewPath())
+            Calculate(form, dialogs, WriteWav(48000, 16, 1.0, 0.1))
+            Control(Of RadioButton)(form, "RadioButton_phon").Checked = True
+            Dim curve As NationalInstruments.UI.WindowsForms.WaveformGraph = Control(Of NationalInstruments.UI.WindowsForms.WaveformGraph)(form, "WaveformGraph1")
+            Assert.Equal("Loudness level LN/Phon", curve.YAxes(0).Caption)
+            Assert.Equal(1.02 * 80, curve.YAxes(0).Range.Maximum, 0)
+            Control(Of RadioButton)(form, "RadioButton_sone").Checked = True
+            Assert.Equal("Loudness N/sone", curve.YAxes(0).Caption)
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ANewPercentileRecomputesBothResults()
+        Using dialogs As New Dialogs()
+            Dim form As Form = Start(NewPath())
+            ' One second at 60 dB, then one at 80 dB.
+            Calculate(form, dialogs, WriteWav(48000, 16, 1.0, 0.01, 0.1))
+            Assert.Equal(80.0, Number(form, "TextBox13"), 0)
+            Dim loud As Double = Number(form, "TextBox1")
+            Control(Of NumericUpDown)(form, "NumericUpDown1").Value = 90
+            Assert.Equal(60.0, Number(form, "TextBox13"), 0)
+            Assert.True(Number(form, "TextBox1") < loud / 3)
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesOneRowPerValueAsTextOrCsv()
+        Using dialogs As New Dialogs()
+            Dim form As Form = Start(NewPath())
+            Click(form, "Button5")
+            Assert.Equal({"No Measurement executed!"}, dialogs.Seen)
+            Calculate(form, dialogs, WriteWav(48000, 16, 1.0, 0.1))
+
+            Dim text As String = NewPath("LoudnessData.txt")
+            dialogs.Add(text)
+            Click(form, "Button5")
+            Dim lines() As String = File.ReadAllLines(text)
+            Assert.Equal("Timestamp [s]" & vbTab & "Loudness level [phon]" & vbTab & "Loudness [sone]", lines(0))
+            ' One second at 500 values a second.
+            Assert.Equal(501, lines.Length)
+            Dim last() As String = lines(500).Split(vbTab(0))
+            Assert.Equal("1.000", last(0))
+            Assert.Equal(80.0, CDbl(last(1)), 0)
+
+            Control(Of CheckBox)(form, "CheckBox1").Checked = True
+            Dim csv As String = NewPath("LoudnessData.csv")
+            dialogs.Add(csv & "|2")
+            Click(form, "Button5")
+            lines = File.ReadAllLines(csv)
+            Assert.Equal(25, lines(0).Split(","c).Length)
+            Assert.Equal("20.5", lines(0).Split(","c).Last())
+            Assert.Equal(501, lines.Length)
+            Dim row() As String = lines(250).Split(","c)
+            Assert.Equal(25, row.Length)
+            ' The bands add up to the loudness.
+            Assert.Equal(CDbl(row(2)), row.Skip(4).Sum(Function(v) CDbl(v)), 2)
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyWavOrAFileThatIsNoWavIsReported()
+        Using dialogs As New Dialogs()
+            Dim form As Form = Start(NewPath())
+            Calculate(form, dialogs, WriteWav(48000, 16, 0))
+            Assert.Equal("Empty Wave File!", dialogs.Seen.Last())
+            Dim text As String = NewPath("notes.wav")
+            File.WriteAllText(text, "not a wave file")
+            dialogs.Add(text)
+            Click(form, "Button4")
+            Assert.Equal("Audio test file can not be opened.", dialogs.Seen.Last())
+            form.Close()
+        End Using
+    End Sub
+
 End Class
