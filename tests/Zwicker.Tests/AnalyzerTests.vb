@@ -4,6 +4,9 @@ Public Class AnalyzerTests
     ''' <summary>The signal at the analyzer's input 1: a 1 kHz tone of 0.1 V peak.</summary>
     Private Shared ReadOnly Tone As String = WriteWav(48000, 16, 1.0, 0.1)
 
+    ''' <summary>Its RMS level in dBV.</summary>
+    Private Shared ReadOnly ToneLevel As Double = 20 * Math.Log10(0.1 * 32767 / 32768 / Math.Sqrt(2))
+
     Public Sub New()
         Environment.SetEnvironmentVariable("UPX_INPUT1", Tone)
     End Sub
@@ -14,8 +17,7 @@ Public Class AnalyzerTests
 
     ''' <summary>The sensitivity of a microphone that gives the tone's RMS level at 94 dB SPL.</summary>
     Private Shared Function ExpectedSensitivity() As String
-        Dim level As Double = 20 * Math.Log10(0.1 * 32767 / 32768 / Math.Sqrt(2))
-        Return (1000 * 10 ^ ((level - 94 + 93.98) / 20)).ToString("0.00") & " mV/Pa"
+        Return (1000 * 10 ^ ((ToneLevel - 94 + 93.98) / 20)).ToString("0.00") & " mV/Pa"
     End Function
 
     ''' <summary>A calibration file as calibration writes it: header, usage byte, CalValue.</summary>
@@ -30,15 +32,16 @@ Public Class AnalyzerTests
     End Function
 
     <Fact>
-    Public Sub CalibrationCountsDownSavesTheFileAndShowsTheSensitivity()
+    Public Sub CalibrationAtASetFrequencyCountsDownSavesTheFileAndShowsTheSensitivity()
         Using dialogs As New Dialogs()
             Dim form As Form = Start(NewPath())
+            Control(Of CheckBox)(form, "CheckBox5").Checked = True
             Control(Of CheckBox)(form, "CheckBox4").Checked = True
             Control(Of NumericUpDown)(form, "NumericUpDown2").Value = 1
             Dim file As String = NewPath("MicCal.icl")
-            dialogs.Add("94", "OK", "", file, "OK")
+            dialogs.Add("94", "1000", "OK", "", file, "OK")
             Click(form, "Button3")
-            Assert.Equal({"Calibration SPL in dBspl", "Connect microphone to Analyzer input 1." & vbCrLf & "Insert microphone into calibrator and switch on calibrator.",
+            Assert.Equal({"Calibration SPL in dBspl", "Calibration Frequency [Hz]", "Connect microphone to Analyzer input 1." & vbCrLf & "Insert microphone into calibrator and switch on calibrator.",
                           "Calibration starts in", "Save microphone calibration as", ExpectedSensitivity()}, dialogs.Seen)
             Assert.Equal(ExpectedSensitivity(), Control(Of TextBox)(form, "TextBox11").Text)
             Assert.Equal(file, Control(Of TextBox)(form, "TextBox2").Text)
@@ -69,7 +72,7 @@ Public Class AnalyzerTests
         Using dialogs As New Dialogs()
             Dim form As Form = Start(NewPath())
             ' Calibrated as 94 dB SPL, the tone is recorded in the 110 dB SPL range.
-            dialogs.Add(CalibrationFile(20 * Math.Log10(0.1 * 32767 / 32768 / Math.Sqrt(2)) - 94))
+            dialogs.Add(CalibrationFile(ToneLevel - 94))
             Click(form, "Button2")
             Control(Of NumericUpDown)(form, "NumericUpDown4").Value = 110
             Control(Of NumericUpDown)(form, "NumericUpDown5").Value = 1
@@ -102,7 +105,7 @@ Public Class AnalyzerTests
     Public Sub OnlineMeasurementReportsAnOverloadAndCanBeCancelled()
         Using dialogs As New Dialogs()
             Dim form As Form = Start(NewPath())
-            dialogs.Add(CalibrationFile(20 * Math.Log10(0.1 * 32767 / 32768 / Math.Sqrt(2)) - 94))
+            dialogs.Add(CalibrationFile(ToneLevel - 94))
             Click(form, "Button2")
             Control(Of CheckBox)(form, "CheckBox7").Checked = False
             ' The 94 dB SPL tone is past the 80 dB SPL range.

@@ -57,7 +57,7 @@ Public Class OfflineTests
         Using dialogs As New Dialogs()
             Dim form As Form = Start(NewPath())
             Control(Of CheckBox)(form, "StartAutomaticallyCheckBox").Checked = True
-            dialogs.Add(WriteWav(48000, 16, 1.0, 0.1))
+            dialogs.Add(WriteWav(44100, 24, 1.0, 0.1))
             Click(form, "Button4")
             Assert.Equal(80.0, Number(form, "TextBox13"), 0)
             form.Close()

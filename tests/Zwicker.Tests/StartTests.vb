@@ -1,5 +1,13 @@
 Public Class StartTests
 
+    ''' <summary>Starts and ends the program once, then edits the working file; returns its text.</summary>
+    Private Shared Function StartAndEdit(ByVal file As String) As String
+        Start(Path.GetDirectoryName(file)).Close()
+        Dim original As String = System.IO.File.ReadAllText(file)
+        System.IO.File.WriteAllText(file, "edited")
+        Return original
+    End Function
+
     <Fact>
     Public Sub FirstStartFillsTheWorkingFolderAndShowsTheWindow()
         Dim folder As String = NewPath()
@@ -67,10 +75,8 @@ Public Class StartTests
     Public Sub AnOlderWorkingFolderIsUpdatedWhenTheUserAgrees()
         Dim folder As String = NewPath()
         Using dialogs As New Dialogs()
-            Start(folder).Close()
             Dim setup As String = Path.Combine(folder, "Setup.txt")
-            Dim original As String = File.ReadAllText(setup)
-            File.WriteAllText(setup, "edited")
+            Dim original As String = StartAndEdit(setup)
             File.WriteAllLines(Path.Combine(folder, "Version.Inf"), {"UPV_Zwicker-Loudness_VER", "0.9"})
             dialogs.Add("Yes")
             Start(folder).Close()
@@ -84,10 +90,8 @@ Public Class StartTests
     Public Sub AModifiedWorkingFileIsRestoredWhenTheUserAgrees()
         Dim folder As String = NewPath()
         Using dialogs As New Dialogs()
-            Start(folder).Close()
             Dim setup As String = Path.Combine(folder, "Setup.txt")
-            Dim original As String = File.ReadAllText(setup)
-            File.WriteAllText(setup, "edited")
+            Dim original As String = StartAndEdit(setup)
             dialogs.Add("No")
             Start(folder).Close()
             Assert.Equal("edited", File.ReadAllText(setup))
@@ -108,6 +112,23 @@ Public Class StartTests
             Click(form, "Button16")
             form.Close()
             Assert.Equal({File.ReadAllText(Path.Combine(GetMember(form, "ProgramDirectory").ToString(), "Data", "Setup.txt")).Replace(vbLf, vbCrLf), "File not found."}, dialogs.Seen)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResizingTheWindowResizesTheGraphs()
+        Using dialogs As New Dialogs()
+            Dim form As Form = Start(NewPath())
+            Dim curve As Control = Control(Of Control)(form, "WaveformGraph1")
+            Dim picture As Control = Control(Of Control)(form, "IntensityGraph1")
+            form.Size = New Drawing.Size(form.Width + 200, form.Height + 100)
+            Dim results As TabControl = Control(Of TabControl)(form, "TabControl2")
+            Assert.Equal(form.Width - 385, results.Width)
+            Assert.Equal(results.Width - 20, curve.Width)
+            Assert.Equal(results.Width - 20, picture.Width)
+            Assert.Equal(CInt((results.Height - 170) / 2), curve.Height)
+            Assert.True(picture.Top > curve.Bottom)
+            form.Close()
         End Using
     End Sub
 
