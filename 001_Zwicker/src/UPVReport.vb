@@ -19,6 +19,7 @@ Public Class UPVReport
     Private WithEvents Document As New PrintDocument
     Private PageGraphics As Graphics
     Private PageBounds As Rectangle
+    Private TextScale As Single = 1
     Private ReadOnly HeadlineFont As New Font(FontFamily.GenericSansSerif, 16, FontStyle.Bold)
     Private ReadOnly SubHeadlineFont As New Font(FontFamily.GenericSansSerif, 12, FontStyle.Bold)
     Private ReadOnly TextFont As New Font(FontFamily.GenericSansSerif, 10)
@@ -54,6 +55,9 @@ Public Class UPVReport
             dialog.Document = Document
             dialog.ShowDialog()
         End Using
+        ' Mono's preview leaves its own controller on the document: later prints and previews
+        ' would go into that closed preview.
+        Document.PrintController = New StandardPrintController
     End Sub
 
     Public Sub Print()
@@ -64,6 +68,9 @@ Public Class UPVReport
         PageGraphics = e.Graphics
         PageBounds = e.MarginBounds
         _CurrentYLocation = PageBounds.Top
+        ' On a printer page Mono places text in points, while lines and images follow the page
+        ' unit (hundredths of an inch).
+        TextScale = If(Type.GetType("Mono.Runtime") IsNot Nothing AndAlso Not Document.PrintController.IsPreview, 0.72F, 1.0F)
         HasMorePages = False
         RaiseEvent PrintPage()
         e.HasMorePages = HasMorePages
@@ -75,20 +82,20 @@ Public Class UPVReport
 
     Public Function AppendHeadline(ByVal Text As String) As PrintResult
         Return Append(HeadlineFont.GetHeight(PageGraphics) + LineSpace,
-            Sub(y) PageGraphics.DrawString(Text, HeadlineFont, Brushes.Black, PageBounds.Left, y))
+            Sub(y) DrawText(Text, HeadlineFont, PageBounds.Left, y))
     End Function
 
     Public Function AppendSubHeadline(ByVal Text As String) As PrintResult
         Return Append(PreSubHeadlineSpace + SubHeadlineSpace,
-            Sub(y) PageGraphics.DrawString(Text, SubHeadlineFont, Brushes.Black, PageBounds.Left, y + PreSubHeadlineSpace))
+            Sub(y) DrawText(Text, SubHeadlineFont, PageBounds.Left, y + PreSubHeadlineSpace))
     End Function
 
     ''' <summary>The label, and its value in a second column.</summary>
     Public Function AppendValueLine(ByVal Label As String, ByVal Value As String) As PrintResult
         Return Append(LineSpace,
             Sub(y)
-                PageGraphics.DrawString(Label, TextFont, Brushes.Black, PageBounds.Left, y)
-                PageGraphics.DrawString(Value, TextFont, Brushes.Black, PageBounds.Left + 150, y)
+                DrawText(Label, TextFont, PageBounds.Left, y)
+                DrawText(Value, TextFont, PageBounds.Left + 150, y)
             End Sub)
     End Function
 
@@ -102,6 +109,10 @@ Public Class UPVReport
         Return Append(Picture.Height,
             Sub(y) PageGraphics.DrawImage(Picture, New RectangleF(PageBounds.Left, y, Picture.Width, Picture.Height)))
     End Function
+
+    Private Sub DrawText(ByVal Text As String, ByVal PrintFont As Font, ByVal X As Single, ByVal Y As Single)
+        PageGraphics.DrawString(Text, PrintFont, Brushes.Black, X * TextScale, Y * TextScale)
+    End Sub
 
     Private Function Append(ByVal Height As Single, ByVal Draw As Action(Of Single)) As PrintResult
         Try

@@ -7,7 +7,8 @@ Imports System.Reflection
 ''' answer goes to the next dialog: a file dialog takes a path (with "|n" for the n-th file type),
 ''' a ValueEntry a number (then Ok), any other dialog the text of the button to press, and ""
 ''' leaves a dialog that closes itself. A dialog with no answer left, or with no such button, is
-''' closed. What each dialog said (a message box's text, else its title) is kept in Seen.
+''' drawn, as a user sees it, then closed. What each dialog said (a message box's text, else its
+''' title) is kept in Seen.
 ''' </summary>
 Friend NotInheritable Class Dialogs
     Implements IDisposable
@@ -50,7 +51,13 @@ Friend NotInheritable Class Dialogs
                 button = If(children.OfType(Of Button)().Any(Function(b) b.Text = "Open"), "Open", "Save")
             End If
             Dim target As Button = children.OfType(Of Button)().FirstOrDefault(Function(b) String.Equals(b.Text, button, StringComparison.OrdinalIgnoreCase))
-            If target Is Nothing Then dialog.Close() Else target.PerformClick()
+            If target IsNot Nothing Then
+                target.PerformClick()
+            Else
+                Application.DoEvents()
+                dialog.Refresh()
+                dialog.Close()
+            End If
         Next
     End Sub
 

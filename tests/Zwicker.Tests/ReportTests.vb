@@ -39,11 +39,15 @@ Public Class ReportTests
         Using dialogs As New Dialogs()
             Dim form As Form = Start(NewPath())
             OfflineTests.Calculate(form, dialogs, WriteWav(48000, 16, 1.0, 0.1))
+            Dim drawn As Integer = 0
+            AddHandler CType(GetMember(form, "RPT"), _Zwicker.UPVReport).PrintPage, Sub() drawn += 1
             ' The PDF printer writes to the PDF folder of the user's home.
             Dim printed As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
             Dim started As DateTime = DateTime.Now.AddSeconds(-1)
             Click(form, "Button13")
             Click(form, "Button14")
+            ' The preview has drawn its pages before the print.
+            Assert.True(drawn > 0)
             Click(form, "Button15")
             form.Close()
             Assert.Equal({"Zwicker audio file", "Page Setup", ""}, dialogs.Seen)
