@@ -287,7 +287,9 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-            'Nothing to do on exceptions
+            Measurebox.Hide()
+            FileClose(4)
+            MessageBox.Show("Error during calibration.", Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
     End Sub
@@ -296,7 +298,7 @@ Partial Public Class Form1
     ''' Reduces a curve for plotting by M = CompressionFactor; on an exception a message is shown
     ''' and the arrays keep what was filled so far.
     ''' </summary>
-    Private Function Compress(Uncompressed As Curve, CompressionFactor As Byte) As Curve
+    Private Function Compress(Uncompressed As Curve, CompressionFactor As Int32) As Curve
         Dim i, K, CompressedSize As Int32
 
         ' Bin count is the input length divided by the factor plus 0.5, rounded by Math.Round;
@@ -328,10 +330,10 @@ Partial Public Class Form1
 
             'Take last point from uncompressed array
             Compress.XArray(CompressedSize - 1) = Uncompressed.XArray(Uncompressed.XArray.Length - 1)
-            Compress.YArray(CompressedSize - 1) = Uncompressed.YArray((CompressedSize - 1) * CompressionFactor - 1)
+            Compress.YArray(CompressedSize - 1) = Uncompressed.YArray(Math.Min((CompressedSize - 1) * CompressionFactor, Uncompressed.YArray.Length - 1))
 
-            If Compress.YArray.Length - 1 > (CompressedSize - 1) * CompressionFactor Then
-                For i = (CompressedSize - 1) * CompressionFactor + 1 To Compress.YArray.Length - 1
+            If Uncompressed.YArray.Length - 1 > (CompressedSize - 1) * CompressionFactor Then
+                For i = (CompressedSize - 1) * CompressionFactor + 1 To Uncompressed.YArray.Length - 1
                     If Uncompressed.YArray(i) > Compress.YArray(CompressedSize - 1) Then
                         Compress.YArray(CompressedSize - 1) = Uncompressed.YArray(i)
                     End If
@@ -349,7 +351,7 @@ Partial Public Class Form1
     ''' Same peak-keeping reduction along the second dimension of each row; the result is
     ''' transposed, its first index being the bin and its second the input row.
     ''' </summary>
-    Private Function CompressX(Uncompressed(,) As Double, XCompressionFactor As Byte) As Double(,)
+    Private Function CompressX(Uncompressed(,) As Double, XCompressionFactor As Int32) As Double(,)
         Dim i, K, L, CompressedSize As Int32
         Dim Compressed(,) As Double
 
@@ -371,10 +373,10 @@ Partial Public Class Form1
                     Next
                 Next
                 'Take last point from uncompressed array
-                Compressed(CompressedSize - 1, i) = Uncompressed(i, (CompressedSize - 1) * XCompressionFactor - 1)
+                Compressed(CompressedSize - 1, i) = Uncompressed(i, (CompressedSize - 1) * XCompressionFactor)
 
-                If Compressed.GetUpperBound(0) > (CompressedSize - 1) * XCompressionFactor Then
-                    For L = (CompressedSize - 1) * XCompressionFactor + 1 To Compressed.GetUpperBound(0)
+                If Uncompressed.GetUpperBound(1) > (CompressedSize - 1) * XCompressionFactor Then
+                    For L = (CompressedSize - 1) * XCompressionFactor + 1 To Uncompressed.GetUpperBound(1)
                         If Uncompressed(i, L) > Compressed(CompressedSize - 1, i) Then
                             Compressed(CompressedSize - 1, i) = Uncompressed(i, L)
                         End If
@@ -493,6 +495,7 @@ Partial Public Class Form1
                         SortedArray(L + 1) = SortedArray(L)
                         SortedArray(K) = Values(i)
                     Next
+                    Exit For
                 Else
                     SortedArray(i) = Values(i)
                 End If
@@ -510,7 +513,7 @@ Partial Public Class Form1
         If _BreakMeasurement Then Exit Function
         ' Math.Round rounds halves to even; e.g. 1000 values at Pct 5 give 949.5, which becomes
         ' slot 950.
-        Slot = CInt(Math.Round(Values.Length * (1.0 - Pct / 100) - 0.5))      'erster Wert < Pct% - 1
+        Slot = Math.Min(CInt(Math.Round(Values.Length * (1.0 - Pct / 100) - 0.5)), Values.Length - 1)      'erster Wert < Pct% - 1
         Return Values(Slot)
 
     End Function
@@ -652,7 +655,7 @@ Partial Public Class Form1
                             ' Block starts advance by the filter-bank block size; a short final
                             ' block holds n Mod blockSize samples, e.g. 100000 samples in blocks
                             ' of 48000 give 48000, 48000 and 4000.
-                            For i = 0 To CType(m_samplesInWavFile, Int32) Step m_blockSizeFilterBank
+                            For i = 0 To CType(m_samplesInWavFile, Int32) - 1 Step m_blockSizeFilterBank
                                 m_numberOfSamples = m_blockSizeFilterBank
 
                                 If (CType(m_samplesInWavFile, Int32) - i) < m_blockSizeFilterBank Then
@@ -777,6 +780,7 @@ Partial Public Class Form1
             Catch ex As Exception
                 ' On any calculation error the block results are dropped and printing is disabled.
                 m_ResultList.Clear()
+                m_SpecificList.Clear()
                 EnablePrinting(False)
             End Try
 
@@ -788,6 +792,7 @@ Partial Public Class Form1
             Measurebox.Hide()
             If _BreakMeasurement Then
                 m_ResultList.Clear()
+                m_SpecificList.Clear()
             End If
             _BreakMeasurement = False
         End Try

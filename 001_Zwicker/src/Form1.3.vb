@@ -74,10 +74,7 @@ Partial Public Class Form1
                         ' 2.44, which rounds to 2 and is raised to 3, and 500 points give 0.49,
                         ' which becomes 1.
                         If Convert.ToDouble(Convert.ToInt32(factor)) < factor Then factor = Convert.ToDouble(Convert.ToInt32(factor)) + 1
-                        ' Convert.ToByte throws OverflowException once the factor exceeds 255,
-                        ' that is above 261,120 points. The Catch below then ends the method and
-                        ' nothing is plotted.
-                        curvesone = Compress(curvesone, Convert.ToByte(factor))
+                        curvesone = Compress(curvesone, Convert.ToInt32(factor))
                     End If
 
                     SendCurve(curvesone)
@@ -109,7 +106,7 @@ Partial Public Class Form1
 
                     If factor > 0 Then
                         If Convert.ToDouble(Convert.ToInt32(factor)) < factor Then factor = Convert.ToDouble(Convert.ToInt32(factor)) + 1
-                        curvephon = Compress(curvephon, Convert.ToByte(factor))
+                        curvephon = Compress(curvephon, Convert.ToInt32(factor))
                     End If
                     SendCurve(curvephon)
 
@@ -161,7 +158,7 @@ Partial Public Class Form1
 
                     If factor > 0 Then
                         If Convert.ToDouble(Convert.ToInt32(factor)) < factor Then factor = Convert.ToDouble(Convert.ToInt32(factor)) + 1
-                        curvesone = Compress(curvesone, Convert.ToByte(factor))
+                        curvesone = Compress(curvesone, Convert.ToInt32(factor))
                     End If
 
                     Dim RangeMax As Double = FindMax(curvesone.YArray)
@@ -195,7 +192,7 @@ Partial Public Class Form1
 
                     If factor > 0 Then
                         If Convert.ToDouble(Convert.ToInt32(factor)) < factor Then factor = Convert.ToDouble(Convert.ToInt32(factor)) + 1
-                        curvephon = Compress(curvephon, Convert.ToByte(factor))
+                        curvephon = Compress(curvephon, Convert.ToInt32(factor))
                     End If
 
                     Dim RangeMax As Double = FindMax(curvephon.YArray)
@@ -243,7 +240,7 @@ Partial Public Class Form1
                 factor = (m_ResultList.Count * m_blockSizeZwicker) / (1024)
                 If factor > 0 Then
                     If Convert.ToDouble(Convert.ToInt32(factor)) < factor Then factor = Convert.ToDouble(Convert.ToInt32(factor)) + 1
-                    yAxisInside = CompressX(yAxisInside, Convert.ToByte(factor))
+                    yAxisInside = CompressX(yAxisInside, Convert.ToInt32(factor))
                 End If
 
                 ' xOffset has advanced once per column from 0.002, so for 3 columns it is 0.008.
@@ -278,7 +275,7 @@ Partial Public Class Form1
                 factor = (m_ResultList.Count * m_blockSizeZwicker) / (1024)
                 If factor > 0 Then
                     If Convert.ToDouble(Convert.ToInt32(factor)) < factor Then factor = Convert.ToDouble(Convert.ToInt32(factor)) + 1
-                    yAxisInside = CompressX(yAxisInside, Convert.ToByte(factor))
+                    yAxisInside = CompressX(yAxisInside, Convert.ToInt32(factor))
                 End If
 
                 Dim RangeMax As Double = FindMax(yAxisInside)
@@ -306,9 +303,10 @@ Partial Public Class Form1
                 ' Lets the new duration and sample rate appear before the long measurement starts.
                 Application.DoEvents()
             Catch ex As Exception
-                ' Execution continues after this message. The conversions below then read whatever
-                ' the two text boxes already hold.
+                ' No measurement runs on a file that can't be opened.
                 MessageBox.Show("Audio test file can not be opened.", "Open File Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                EnablePrinting(False)
+                Exit Sub
             End Try
         End With
 
@@ -339,6 +337,9 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub UpdatePercentiles()
         If m_ResultList.Count > 0 Then
+            ' Only the call that runs the calculation ends it in the Finally below; a call that
+            ' comes in while it runs leaves the run as it is.
+            Dim Running As Boolean = Not CalculationRunning
             Try
                 If CalculationRunning = False Then
                     CalculationRunning = True
@@ -386,14 +387,18 @@ Partial Public Class Form1
                 End If
             Catch ex As Exception
             Finally
-                If _BreakMeasurement = True Then
-                    ' RPT_PrintPage tests for this exact text to decide whether the result section
-                    ' is printed.
-                    TextBox1.Text = "---"
+                If Running Then
+                    If _BreakMeasurement = True Then
+                        ' RPT_PrintPage tests for this exact text to decide whether the result
+                        ' section is printed.
+                        TextBox1.Text = "---"
+                    End If
+                    ' Cleared after each run, so a cancel applies only to the run in progress.
+                    _BreakMeasurement = False
+                    ' A cancelled or failed run ends here too, so later requests run again.
+                    CalculationRunning = False
+                    Measurebox.Hide()
                 End If
-                ' Cleared after each run, so a cancel applies only to the run in progress.
-                _BreakMeasurement = False
-                Measurebox.Hide()
             End Try
         End If
     End Sub
@@ -532,6 +537,8 @@ Partial Public Class Form1
                         If printRes = UPVReport.PrintResult.Success Then
                             PagePoint = PagePoint + 1
                         ElseIf printRes = UPVReport.PrintResult.PageFull Then
+                            ' The whole section is built again on the next page.
+                            PagePoint = 2
                             .HasMorePages = True
                         Else
                             MessageBox.Show("Report designing failed!", "Print Error")
@@ -539,7 +546,8 @@ Partial Public Class Form1
                         End If
 
                     Else
-                        PagePoint = PagePoint + 1
+                        ' Skips both value lines, on to the chart sections at 4.
+                        PagePoint = PagePoint + 2
                     End If
                 End If
 
@@ -666,11 +674,14 @@ Partial Public Class Form1
             FileOpen(1, fname, OpenMode.Output)
 
             Dim separator As String
+            Dim NumberFormat As IFormatProvider = Globalization.CultureInfo.CurrentCulture
             ' FilterIndex counts from 1; the first filter is the tab-separated text file.
             If ofn.FilterIndex = 1 Then
                 separator = vbTab
             Else
                 separator = ","
+                ' Numbers between commas take a decimal point, whatever the culture.
+                NumberFormat = Globalization.CultureInfo.InvariantCulture
             End If
 
             TxtBuffer = "Timestamp [s]" & separator & "Loudness level [phon]" & separator & "Loudness [sone]"
@@ -679,7 +690,7 @@ Partial Public Class Form1
                 TxtBuffer = TxtBuffer & separator & "Specific loudness [sone/Bark]"
                 ' Labels 0.5 to 20.5, one for each band column written below.
                 For i As Integer = 1 To 21 '1runtime
-                    TxtBuffer = TxtBuffer & separator & (i - 0.5).ToString
+                    TxtBuffer = TxtBuffer & separator & (i - 0.5).ToString(NumberFormat)
                 Next
             End If
 
@@ -692,7 +703,7 @@ Partial Public Class Form1
 
                     ' Column order must follow the header: ResultVolume (phon) comes before Result
                     ' (sone).
-                    TxtBuffer = HeightResolution.ToString("0.000") & separator & Result.ResultVolume(TimeInside).ToString("0.0000") & separator & Result(TimeInside).ToString("0.0000")
+                    TxtBuffer = HeightResolution.ToString("0.000", NumberFormat) & separator & Result.ResultVolume(TimeInside).ToString("0.0000", NumberFormat) & separator & Result(TimeInside).ToString("0.0000", NumberFormat)
 
                     If CheckBox1.Checked Then
                         ' This extra separator leaves an empty cell under the "Specific loudness
@@ -700,7 +711,7 @@ Partial Public Class Form1
                         ' 20.5 label.
                         TxtBuffer = TxtBuffer & separator
                         For clim = 0 To 20 '0runtime
-                            TxtBuffer = TxtBuffer & separator & SpecificLoudness(clim, TimeInside).ToString("0.0000")
+                            TxtBuffer = TxtBuffer & separator & SpecificLoudness(clim, TimeInside).ToString("0.0000", NumberFormat)
                         Next
                     End If
 

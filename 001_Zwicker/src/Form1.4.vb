@@ -100,15 +100,21 @@ Partial Public Class Form1
                         File.Copy(tmpFile, DestFile, True)
                     Next
 
-                    For Each tmpFile As String In Directory.GetFiles(ProgramDirectory + "\Data\Setups")
-                        DestFile = WorkingDirectory & "\Setups\" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar) + 1)
-                        File.Copy(tmpFile, DestFile, True)
-                    Next
+                    If Directory.Exists(ProgramDirectory + "\Data\Setups") Then
+                        Directory.CreateDirectory(WorkingDirectory + "\Setups")
+                        For Each tmpFile As String In Directory.GetFiles(ProgramDirectory + "\Data\Setups")
+                            DestFile = WorkingDirectory & "\Setups\" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar) + 1)
+                            File.Copy(tmpFile, DestFile, True)
+                        Next
+                    End If
 
-                    For Each tmpFile As String In Directory.GetFiles(ProgramDirectory + "\Data\Profiles")
-                        DestFile = WorkingDirectory & "\Profiles\" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar) + 1)
-                        File.Copy(tmpFile, DestFile, True)
-                    Next
+                    If Directory.Exists(ProgramDirectory + "\Data\Profiles") Then
+                        Directory.CreateDirectory(WorkingDirectory + "\Profiles")
+                        For Each tmpFile As String In Directory.GetFiles(ProgramDirectory + "\Data\Profiles")
+                            DestFile = WorkingDirectory & "\Profiles\" & tmpFile.Substring(tmpFile.LastIndexOf(Path.DirectorySeparatorChar) + 1)
+                            File.Copy(tmpFile, DestFile, True)
+                        Next
+                    End If
 
                     Call WriteVersionFile()
                 Else
@@ -347,6 +353,8 @@ Partial Public Class Form1
                     Catch excDescript
 
                         MessageBox.Show("Audio test file can not be opened.", "Open File Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        ' No automatic start on a file that can't be opened.
+                        Exit Sub
 
                     End Try
                 End With

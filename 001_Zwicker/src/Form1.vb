@@ -261,7 +261,7 @@ Partial Public Class Form1
                 ' A stored value above 1.0E+37 means it has not been read yet. Both channels are
                 ' fetched together: address 8 fills index 0 and address 9 fills index 1, so
                 ' channel n is returned from index n-1.
-                If _CalRange(Channel) > 1.0E+37 Then
+                If _CalRange(Channel - 1) > 1.0E+37 Then
                     UPVCommand("DIAGnostic:PASSword '1.4142'")
                     UPVCommand("DIAGnostic:ADJustment AANLr0")
                     UPVCommand("DIAGnostic:ADJustment:ADDRess 8")
@@ -662,6 +662,7 @@ Partial Public Class Form1
                 FileClose(4)
             End If
         Catch ex As Exception
+            FileClose(4)
             MessageBox.Show("Error while reading version file.", "Input and Output Calibration for PESQ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 

@@ -92,6 +92,7 @@ Public Class WaveFileReader
     Private ChunkEnd As Long   'end of Data Chunk expressed in bytes minus the Data ID tag and the size info
     Private SampleCount As Long   '  SampleCount = _Header.SamplesPerSecond * _Header.DurationInSeconds
     'Samplescale
+    Private Fs8 As Double = 2 ^ 7 'double is 64 bit
     Private Fs16 As Double = 2 ^ 15 'double is 64 bit
     Private Fs24 As Double = 2 ^ 23 'double is 64 bit
     Private Fs32 As Double = 2 ^ 31 'double is 64 bit
@@ -300,7 +301,8 @@ Public Class WaveFileReader
             If fs.Length < fs.Position + ChunkSize Then
                 Throw New Exception("Unexpected end of file")
             End If
-            fs.Position += ChunkSize
+            ' A chunk of odd size is followed by a pad byte.
+            fs.Position += ChunkSize + (ChunkSize And 1)
 
         End If
         OpenNextDataChunk = IsDataCheck
@@ -320,28 +322,35 @@ Public Class WaveFileReader
         End If
 
         FileAttr = IO.File.GetAttributes(FileName)
-        FileAttr = FileAttr And -2147483648
+        FileAttr = FileAttr And Not FileAttributes.ReadOnly
 
         IO.File.SetAttributes(FileName, FileAttr)
 
+        CloseFile()
         fs = New FileStream(FileName, FileMode.Open)
         br = New BinaryReader(fs)
         fs.Position = 0
 
-        ReadHeader()
+        Try
+            ReadHeader()
 
-        SampleCount = CInt(Math.Round(_Header.SamplesPerSecond * _Header.DurationInSeconds))
-        If SampleCount < 0 Then
-            SampleCount = 0
-        ElseIf SampleCount > fs.Length Then
-            SampleCount = fs.Length
-        End If
+            SampleCount = CInt(Math.Round(_Header.SamplesPerSecond * _Header.DurationInSeconds))
+            If SampleCount < 0 Then
+                SampleCount = 0
+            ElseIf SampleCount > fs.Length Then
+                SampleCount = fs.Length
+            End If
 
-        'find the next data chunk
-        Dim bResult As Boolean
-        Do
-            bResult = OpenNextDataChunk()
-        Loop While bResult = False
+            'find the next data chunk
+            Dim bResult As Boolean
+            Do
+                bResult = OpenNextDataChunk()
+            Loop While bResult = False
+        Catch
+            ' A file that can't be read is not kept open.
+            fs.Close()
+            Throw
+        End Try
 
         IsOpen = True
         Return IsOpen
@@ -393,13 +402,17 @@ Public Class WaveFileReader
 
         For SampleIndex = 0 To SampleCount - 1
 
-            If fs.Position < fs.Length - 1 Then         'fs.Length - 1
+            If fs.Position < Math.Min(ChunkEnd, fs.Length) - 1 Then         'end of the data chunk - 1
 
                 LoopCount += 1
 
                 Select Case _Header.BitsPerSample
                     Case 32
-                        SampleData(SampleIndex) = (br.ReadInt32) / Fs32
+                        If _Header.FormatTag = WaveFile.formatTagString.IEEEfloat Then
+                            SampleData(SampleIndex) = br.ReadSingle
+                        Else
+                            SampleData(SampleIndex) = (br.ReadInt32) / Fs32
+                        End If
                     Case 24
                         Dim intvar As Integer
                         intvar = br.ReadByte
@@ -411,6 +424,9 @@ Public Class WaveFileReader
                         SampleData(SampleIndex) = (intvar / Fs24)
                     Case 16
                         SampleData(SampleIndex) = (br.ReadInt16) / Fs16
+                    Case 8
+                        ' 8-bit samples are unsigned, with silence at 128.
+                        SampleData(SampleIndex) = (br.ReadByte - 128) / Fs8
                 End Select
 
             End If
@@ -426,13 +442,17 @@ Public Class WaveFileReader
 
         For SampleIndex = 0 To BlockLength - 1
 
-            If fs.Position < fs.Length - 1 Then
+            If fs.Position < Math.Min(ChunkEnd, fs.Length) - 1 Then
 
                 LoopCount += 1
 
                 Select Case _Header.BitsPerSample
                     Case 32
-                        SampleData(SampleIndex) = (br.ReadInt32) / Fs32
+                        If _Header.FormatTag = WaveFile.formatTagString.IEEEfloat Then
+                            SampleData(SampleIndex) = br.ReadSingle
+                        Else
+                            SampleData(SampleIndex) = (br.ReadInt32) / Fs32
+                        End If
                     Case 24
                         Dim intvar As Integer
                         intvar = br.ReadByte
@@ -444,6 +464,9 @@ Public Class WaveFileReader
                         SampleData(SampleIndex) = (intvar / Fs24)
                     Case 16
                         SampleData(SampleIndex) = (br.ReadInt16) / Fs16
+                    Case 8
+                        ' 8-bit samples are unsigned, with silence at 128.
+                        SampleData(SampleIndex) = (br.ReadByte - 128) / Fs8
                 End Select
 
             Else
@@ -455,7 +478,7 @@ Public Class WaveFileReader
 
         Next
 
-        If SampleIndex = BlockLength And fs.Position = fs.Length Then
+        If SampleIndex = BlockLength And fs.Position = Math.Min(ChunkEnd, fs.Length) Then
             'OK, reached end of file exactly on the last sample of the requested block
             EndOfFile = True
         End If

@@ -42,6 +42,8 @@ namespace Zwicker
                 // e.g. 48000/2000 gives factor 24, so a 4800-sample block yields 200 values.
                 int numOfLoudnessValues = (int)((double)_blockSizeFilterBank / m_sampleDownFactor);
 
+                // The buffers of an earlier setup are released before new ones are allocated.
+                freeBuffers();
                 Zwicker_Dll_Wrapper.malloc1dim(ref m_sourceSamples, _blockSizeFilterBank);
                 Zwicker_Dll_Wrapper.malloc1dim(ref m_resultLoudness, numOfLoudnessValues);
                 Zwicker_Dll_Wrapper.malloc1dim(ref m_resultVolumeLevel, numOfLoudnessValues);
@@ -93,11 +95,20 @@ namespace Zwicker
                 exceptionHandler.handleException(m_callbacks_Wrapper, ex);
             }
         }
+        private static void freeBuffers()
+        {
+            Zwicker_Dll_Wrapper.free1dim(ref m_sourceSamples);
+            Zwicker_Dll_Wrapper.free1dim(ref m_resultLoudness);
+            Zwicker_Dll_Wrapper.free1dim(ref m_resultVolumeLevel);
+            Zwicker_Dll_Wrapper.free2dim(ref m_resultSpecificLoudness, m_resultSpecificLoudness.bound0);
+        }
+
         public static void exit_Zwicker()
         {
             try
             {
                 Zwicker_Dll_Wrapper.exit_Zwicker();
+                freeBuffers();
             }
             catch (Exception ex)
             {

@@ -27,7 +27,7 @@ namespace Zwicker
         public extern static void malloc2dim(ref array2dim structName, int index0, int index1);
 
         [DllImport("Zwicker_Dll.dll")]
-        public extern static void free2dim(ref array1dim structName, int index0);
+        public extern static void free2dim(ref array2dim structName, int index0);
 
         /// <summary>
         /// Field order and types must match the native struct exactly, since it is passed by

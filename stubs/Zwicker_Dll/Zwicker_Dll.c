@@ -138,14 +138,14 @@ void malloc2dim(array2dim *structName, int index0, int index1)
     structName->bound1 = index1;
 }
 
-/* The wrapper passes the rows' pointer and their count. */
-void free2dim(array1dim *structName, int index0)
+/* The wrapper passes the array and its row count. */
+void free2dim(array2dim *structName, int index0)
 {
-    double **rows = (double **)structName->ptrOnArray;
     int i;
     for (i = 0; i < index0; i++)
-        free(rows[i]);
-    free(rows);
+        free(structName->ptrOnArray[i]);
+    free(structName->ptrOnArray);
     structName->ptrOnArray = NULL;
     structName->bound0 = 0;
+    structName->bound1 = 0;
 }

@@ -121,7 +121,8 @@ Friend Module Program
         Return form
     End Function
 
-    ''' <summary>A mono PCM WAV: amplitude(s) of a 1 kHz tone, each for the given seconds.</summary>
+    ''' <summary>A mono PCM WAV: amplitude(s) of a 1 kHz tone, each for the given seconds.
+    ''' 8-bit samples are unsigned.</summary>
     Function WriteWav(ByVal rate As Integer, ByVal bits As Integer, ByVal seconds As Double, ParamArray amplitudes() As Double) As String
         Dim file As String = NewPath("tone.wav")
         Dim count As Integer = CInt(rate * seconds)
@@ -141,7 +142,7 @@ Friend Module Program
             writer.Write(bytes * count * amplitudes.Length)
             For Each amplitude As Double In amplitudes
                 For i As Integer = 0 To count - 1
-                    Dim value As Long = CLng(amplitude * Math.Sin(2 * Math.PI * 1000 * i / rate) * (2 ^ (bits - 1) - 1))
+                    Dim value As Long = CLng(amplitude * Math.Sin(2 * Math.PI * 1000 * i / rate) * (2 ^ (bits - 1) - 1)) + If(bits = 8, 128, 0)
                     writer.Write(BitConverter.GetBytes(value), 0, bytes)
                 Next
             Next

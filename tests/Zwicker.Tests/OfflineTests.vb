@@ -7,6 +7,18 @@ Public Class OfflineTests
         Click(form, "Button1")
     End Sub
 
+    ''' <summary>Does the step, pressing Cancel as soon as the progress box shows.</summary>
+    Friend Shared Sub CancelNextRun(ByVal form As Form, ByVal [step] As Action)
+        Dim box As Form = CType(GetMember(form, "Measurebox"), Form)
+        Dim cancel As EventHandler = Sub() If box.Visible Then Control(Of Button)(box, "BreakButton").PerformClick()
+        AddHandler box.VisibleChanged, cancel
+        Try
+            [step]()
+        Finally
+            RemoveHandler box.VisibleChanged, cancel
+        End Try
+    End Sub
+
     Friend Shared Function Number(ByVal form As Form, ByVal textBox As String) As Double
         Return Val(Control(Of TextBox)(form, textBox).Text)
     End Function
@@ -41,14 +53,23 @@ Public Class OfflineTests
             Assert.Equal("Loudness N/sone", curve.YAxes(0).Caption)
             Assert.Equal(2.0, curve.XAxes(0).Range.Maximum, 1)
             Assert.Equal(1.02 * soft, curve.YAxes(0).Range.Maximum, 0)
-            Assert.True(Control(Of NationalInstruments.UI.WindowsForms.IntensityGraph)(form, "IntensityGraph1").Plots(0).ColorScale.Range.Maximum > 0)
+            Dim picture As NationalInstruments.UI.WindowsForms.IntensityGraph = Control(Of NationalInstruments.UI.WindowsForms.IntensityGraph)(form, "IntensityGraph1")
+            Assert.True(picture.Plots(0).ColorScale.Range.Maximum > 0)
+            ' Two seconds are twenty whole blocks: the picture ends with the recording.
+            Assert.Equal(2.0, picture.XAxes(0).Range.Maximum, 1)
             Assert.True(Control(Of Button)(form, "Button14").Enabled)
 
             Calculate(form, dialogs, WriteWav(48000, 16, 2.0, 0.316))
             Assert.Equal(90.0, Number(form, "TextBox13"), 0)
             Assert.True(Number(form, "TextBox1") > 1.8 * soft)
+            Calculate(form, dialogs, WriteWav(48000, 8, 1.0, 0.1))
+            Assert.Equal(80.0, Number(form, "TextBox13"), 0)
+
+            ' A recording of almost nine minutes is plotted too.
+            Calculate(form, dialogs, WriteWav(8000, 16, 530, 0.1))
+            Assert.Equal(530.0, curve.XAxes(0).Range.Maximum, 0)
             form.Close()
-            Assert.Equal(2, dialogs.Seen.Count)
+            Assert.Equal(4, dialogs.Seen.Count)
         End Using
     End Sub
 
@@ -90,6 +111,12 @@ Public Class OfflineTests
             Control(Of NumericUpDown)(form, "NumericUpDown1").Value = 90
             Assert.Equal(60.0, Number(form, "TextBox13"), 0)
             Assert.True(Number(form, "TextBox1") < loud / 3)
+
+            ' A refresh cancelled in its progress box shows "---"; the next change runs again.
+            CancelNextRun(form, Sub() Control(Of NumericUpDown)(form, "NumericUpDown1").Value = 50)
+            Assert.Equal("---", Control(Of TextBox)(form, "TextBox1").Text)
+            Control(Of NumericUpDown)(form, "NumericUpDown1").Value = 10
+            Assert.Equal(80.0, Number(form, "TextBox13"), 0)
             form.Close()
         End Using
     End Sub
@@ -113,10 +140,17 @@ Public Class OfflineTests
             Assert.Equal("1.000", last(0))
             Assert.Equal(80.0, CDbl(last(1)), 0)
 
+            ' Written where the decimal separator is a comma.
             Control(Of CheckBox)(form, "CheckBox1").Checked = True
             Dim csv As String = NewPath("LoudnessData.csv")
             dialogs.Add(csv & "|2")
-            Click(form, "Button5")
+            Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Try
+                Click(form, "Button5")
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
             lines = File.ReadAllLines(csv)
             Assert.Equal(25, lines(0).Split(","c).Length)
             Assert.Equal("20.5", lines(0).Split(","c).Last())
@@ -139,6 +173,11 @@ Public Class OfflineTests
             File.WriteAllText(text, "not a wave file")
             dialogs.Add(text)
             Click(form, "Button4")
+            Assert.Equal("Audio test file can not be opened.", dialogs.Seen.Last())
+            ' The file is not held open, and a start on it ends with the same message.
+            File.WriteAllText(text, "still not a wave file")
+            Click(form, "Button1")
+            Assert.Equal(5, dialogs.Seen.Count)
             Assert.Equal("Audio test file can not be opened.", dialogs.Seen.Last())
             form.Close()
         End Using

@@ -30,6 +30,21 @@ Public Class ReportTests
             Control(Of TextBox)(form, "TextBox6").Text = "Fan"
             Assert.Equal(1, Pages(form).Length)
             Assert.Equal(withoutTestObject + report.LineSpace / 2 + report.PreSubHeadlineSpace + report.SubHeadlineSpace + report.LineSpace, report.CurrentYLocation)
+
+            ' When only the result's last line does not fit, the result goes on the next page.
+            Dim margins As Margins = CType(GetMember(report, "Document"), PrintDocument).DefaultPageSettings.Margins
+            Dim shift As Integer = CInt(report.PageBottom - report.CurrentYLocation + report.LineSpace / 2)
+            margins.Bottom += shift
+            Assert.Equal(2, Pages(form).Length)
+            Assert.Equal(margins.Top + report.LineSpace / 2 + report.PreSubHeadlineSpace + report.SubHeadlineSpace + 3 * report.LineSpace, report.CurrentYLocation)
+            margins.Bottom -= shift
+
+            ' A cancelled result ("---") is left out, and the charts still follow.
+            OfflineTests.CancelNextRun(form, Sub() Control(Of NumericUpDown)(form, "NumericUpDown1").Value = 50)
+            For Each chart As String In {"CheckBox2", "CheckBox3", "CheckBox6"}
+                Control(Of CheckBox)(form, chart).Checked = True
+            Next
+            Assert.Equal(2, Pages(form).Length)
             form.Close()
         End Using
     End Sub

@@ -15,8 +15,13 @@ Public Class RuleTests
 
     <Fact>
     Public Sub TheWaveReaderDecodesSignedSamplesWholeOrInBlocks()
-        ' Eight 24-bit samples of a 1 kHz tone at 8 kHz, amplitude 0.5.
+        ' Eight 24-bit samples of a 1 kHz tone at 8 kHz, amplitude 0.5, then a chunk of text.
         Dim file As String = WriteWav(8000, 24, 0.001, 0.5)
+        Using writer As New BinaryWriter(System.IO.File.Open(file, FileMode.Append))
+            writer.Write("LIST".ToCharArray())
+            writer.Write(4)
+            writer.Write("INFO".ToCharArray())
+        End Using
         Dim reader As New WaveFileReader
         reader.OpenFile(file)
         Dim count As Integer = 0
@@ -34,6 +39,24 @@ Public Class RuleTests
         Assert.True(endOfFile)
         Assert.Equal(8, count)
         Assert.Equal(-0.5, rest(1), 4)
+
+        ' 8-bit samples are unsigned.
+        reader.OpenFile(WriteWav(8000, 8, 0.001, 0.5))
+        endOfFile = False
+        rest = reader.GetMonoSamplesBlock(count, 8, endOfFile)
+        Assert.True(endOfFile)
+        Assert.Equal(0.35, rest(1), 2)
+
+        ' 32-bit samples in floating point.
+        file = WriteWav(8000, 32, 0.001, 0.5)
+        Dim bytes() As Byte = System.IO.File.ReadAllBytes(file)
+        bytes(20) = 3
+        For i As Integer = 44 To bytes.Length - 4 Step 4
+            BitConverter.GetBytes(CSng(BitConverter.ToInt32(bytes, i) / 2 ^ 31)).CopyTo(bytes, i)
+        Next
+        System.IO.File.WriteAllBytes(file, bytes)
+        reader.OpenFile(file)
+        Assert.Equal(0.3536, reader.GetMonoSamples(count)(1), 4)
         reader.CloseFile()
     End Sub
 
