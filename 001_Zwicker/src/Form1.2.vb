@@ -186,7 +186,7 @@ Partial Public Class Form1
                 If _BreakMeasurement Then EndMeasuring() : Exit Sub
                 UPVCommand("SENSe:FREQuency:SELect FIX")
                 If _BreakMeasurement Then EndMeasuring() : Exit Sub
-                UPVCommand("SENSe:FREQuency " & CalibrationFrequency.ToString & " HZ")
+                UPVCommand("SENSe:FREQuency " & CalibrationFrequency.ToString(Globalization.CultureInfo.InvariantCulture) & " HZ")
                 If _BreakMeasurement Then EndMeasuring() : Exit Sub
                 UPVCommand("SENSe:NOTCh OFF")
                 If _BreakMeasurement Then EndMeasuring() : Exit Sub
@@ -397,12 +397,12 @@ Partial Public Class Form1
         LastIndex = ValueArray.Length - 1
         Try
             ' The first value uses default formatting, the rest scientific notation with five
-            ' decimals; ToString follows the current culture, which sets the decimal separator. An
-            ' empty array makes this return String.Empty.
-            result = (Math.Abs(ValueArray(0)) * Factor).ToString
+            ' decimals, each with a decimal point, as the commas separate the values. An empty
+            ' array makes this return String.Empty.
+            result = (Math.Abs(ValueArray(0)) * Factor).ToString(Globalization.CultureInfo.InvariantCulture)
             For i = 1 To LastIndex
                 If i < ValueArray.Length Then
-                    result &= "," & (Math.Abs(ValueArray(i)) * Factor).ToString("0.00000E+00")
+                    result &= "," & (Math.Abs(ValueArray(i)) * Factor).ToString("0.00000E+00", Globalization.CultureInfo.InvariantCulture)
                 End If
             Next i
             Return result
@@ -533,8 +533,8 @@ Partial Public Class Form1
         If ((UPV.ErrorString = String.Empty)) Then
             Try
                 UPVCommand("MMEM:LOAD:STAT '" & WorkingDirectory & "/Setups/REC.set'")
-                UPVCommand("SENSe:VOLTage:RANGe:VALue " & RangeAbsolute.ToString)
-                UPVCommand("SENSe:FUNCtion:RECord:LENGth " & m_recordLength.ToString)
+                UPVCommand("SENSe:VOLTage:RANGe:VALue " & RangeAbsolute.ToString(Globalization.CultureInfo.InvariantCulture))
+                UPVCommand("SENSe:FUNCtion:RECord:LENGth " & m_recordLength.ToString(Globalization.CultureInfo.InvariantCulture))
                 UPVCommand("SENSe:FUNCtion:RECord:FILE '" & FileName & "'")
                 UPVCommand("SENSe:FUNCtion:RECord:TRIGger:SOURce MANual")
                 Measurebox.MeasurementDuration = m_recordLength
@@ -673,11 +673,10 @@ Partial Public Class Form1
 
                                 calc_Zwicker(m_samplesToProcess, 0, m_numberOfSamples, m_fieldType,
                                     m_resultLoudness, m_resultVolumeLevel, m_resultSpecific)
-                                ' Trims the outputs to this block's model values; the Double bound
-                                ' is rounded half to even, e.g. 4000/96 - 1 ≈ 40.67 gives upper
-                                ' bound 41.
-                                ReDim Preserve m_resultLoudness((m_numberOfSamples / m_sampleDownFactor) - 1)
-                                ReDim Preserve m_resultVolumeLevel((m_numberOfSamples / m_sampleDownFactor) - 1)
+                                ' Trims the outputs to this block's model values, as many as the
+                                ' wrapper copies back, e.g. 4000/96 ≈ 41.67 gives 41 values.
+                                ReDim Preserve m_resultLoudness(Fix(m_numberOfSamples / m_sampleDownFactor) - 1)
+                                ReDim Preserve m_resultVolumeLevel(Fix(m_numberOfSamples / m_sampleDownFactor) - 1)
 
 
                                 ResultCounter += 1
@@ -723,8 +722,8 @@ Partial Public Class Form1
                                      m_resultLoudness, m_resultVolumeLevel, m_resultSpecific)
 
                                 ResultCounter += 1
-                                ReDim Preserve m_resultLoudness((FileBlockSize / m_sampleDownFactor) - 1)
-                                ReDim Preserve m_resultVolumeLevel((FileBlockSize / m_sampleDownFactor) - 1)
+                                ReDim Preserve m_resultLoudness(Fix(FileBlockSize / m_sampleDownFactor) - 1)
+                                ReDim Preserve m_resultVolumeLevel(Fix(FileBlockSize / m_sampleDownFactor) - 1)
 
                                 Result = New m_Result(m_resultLoudness, m_resultVolumeLevel)
                                 spectrum = New m_SpecificLoudness(m_resultSpecific)

@@ -113,6 +113,16 @@ Public Class AnalyzerTests
             Click(form, "Button7")
             Assert.Equal("Select higher SPL range and try again!", dialogs.Seen.Last())
             Assert.Equal(String.Empty, Control(Of TextBox)(form, "TextBox13").Text)
+            ' The same where the decimal separator is a comma.
+            Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Try
+                Click(form, "Button7")
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
+            Assert.Equal(2, dialogs.Seen.Where(Function(text) text = "Select higher SPL range and try again!").Count())
+            Assert.Equal(String.Empty, Control(Of TextBox)(form, "TextBox13").Text)
 
             ' Cancel in the progress box half a second into a 20 s recording.
             Control(Of NumericUpDown)(form, "NumericUpDown4").Value = 110

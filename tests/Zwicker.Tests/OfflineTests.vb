@@ -62,8 +62,10 @@ Public Class OfflineTests
             Calculate(form, dialogs, WriteWav(48000, 16, 2.0, 0.316))
             Assert.Equal(90.0, Number(form, "TextBox13"), 0)
             Assert.True(Number(form, "TextBox1") > 1.8 * soft)
-            Calculate(form, dialogs, WriteWav(48000, 8, 1.0, 0.1))
+            ' 8-bit; its last block of 4000 samples gives 41 values, 541 in all.
+            Calculate(form, dialogs, WriteWav(48000, 8, 52000 / 48000, 0.1))
             Assert.Equal(80.0, Number(form, "TextBox13"), 0)
+            Assert.Equal(1.082, curve.XAxes(0).Range.Maximum, 3)
 
             ' A recording of almost nine minutes is plotted too.
             Calculate(form, dialogs, WriteWav(8000, 16, 530, 0.1))
