@@ -292,9 +292,9 @@ Public Class WaveFileReader
         ChunkSize = IntegerVar
 
         If StringVar = "data" Then
-            'record the position of the end of the data chunk
+            'record the position of the end of the data chunk; a cut-off file ends at its length
 
-            ChunkEnd = fs.Position + ChunkSize
+            ChunkEnd = Math.Min(fs.Position + ChunkSize, fs.Length)
             IsDataCheck = True
         Else
             'jump the stream to the next chunk start
@@ -402,7 +402,7 @@ Public Class WaveFileReader
 
         For SampleIndex = 0 To SampleCount - 1
 
-            If fs.Position < Math.Min(ChunkEnd, fs.Length) - 1 Then         'end of the data chunk - 1
+            If fs.Position < ChunkEnd - 1 Then         'end of the data chunk - 1
 
                 LoopCount += 1
 
@@ -442,7 +442,7 @@ Public Class WaveFileReader
 
         For SampleIndex = 0 To BlockLength - 1
 
-            If fs.Position < Math.Min(ChunkEnd, fs.Length) - 1 Then
+            If fs.Position < ChunkEnd - 1 Then
 
                 LoopCount += 1
 
@@ -478,7 +478,7 @@ Public Class WaveFileReader
 
         Next
 
-        If SampleIndex = BlockLength And fs.Position = Math.Min(ChunkEnd, fs.Length) Then
+        If SampleIndex = BlockLength And fs.Position = ChunkEnd Then
             'OK, reached end of file exactly on the last sample of the requested block
             EndOfFile = True
         End If

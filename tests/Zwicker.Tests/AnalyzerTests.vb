@@ -114,13 +114,7 @@ Public Class AnalyzerTests
             Assert.Equal("Select higher SPL range and try again!", dialogs.Seen.Last())
             Assert.Equal(String.Empty, Control(Of TextBox)(form, "TextBox13").Text)
             ' The same where the decimal separator is a comma.
-            Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-            Try
-                Click(form, "Button7")
-            Finally
-                Threading.Thread.CurrentThread.CurrentCulture = culture
-            End Try
+            WithCommaDecimals(Sub() Click(form, "Button7"))
             Assert.Equal(2, dialogs.Seen.Where(Function(text) text = "Select higher SPL range and try again!").Count())
             Assert.Equal(String.Empty, Control(Of TextBox)(form, "TextBox13").Text)
 

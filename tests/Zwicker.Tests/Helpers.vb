@@ -121,6 +121,17 @@ Friend Module Program
         Return form
     End Function
 
+    ''' <summary>Does the step in a culture whose decimal separator is a comma.</summary>
+    Sub WithCommaDecimals(ByVal [step] As Action)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            [step]()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     ''' <summary>A mono PCM WAV: amplitude(s) of a 1 kHz tone, each for the given seconds.
     ''' 8-bit samples are unsigned.</summary>
     Function WriteWav(ByVal rate As Integer, ByVal bits As Integer, ByVal seconds As Double, ParamArray amplitudes() As Double) As String

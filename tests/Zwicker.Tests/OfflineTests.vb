@@ -146,13 +146,7 @@ Public Class OfflineTests
             Control(Of CheckBox)(form, "CheckBox1").Checked = True
             Dim csv As String = NewPath("LoudnessData.csv")
             dialogs.Add(csv & "|2")
-            Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-            Try
-                Click(form, "Button5")
-            Finally
-                Threading.Thread.CurrentThread.CurrentCulture = culture
-            End Try
+            WithCommaDecimals(Sub() Click(form, "Button5"))
             lines = File.ReadAllLines(csv)
             Assert.Equal(25, lines(0).Split(","c).Length)
             Assert.Equal("20.5", lines(0).Split(","c).Last())
