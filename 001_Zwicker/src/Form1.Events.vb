@@ -256,13 +256,9 @@ Partial Public Class Form1
 
 
     Private Sub EnableStartButton()
-        Dim tmpEnable As Boolean = True
-
         ' The start button is enabled only when CalValue is below 1.0E+32. The 2.0E+32 set at load
         ' fails this test.
-        tmpEnable = tmpEnable And (_CalibrationDevice.CalValue < 1.0E+32)
-
-        Button7.Enabled = tmpEnable
+        Button7.Enabled = _CalibrationDevice.CalValue < 1.0E+32
     End Sub
 
     Private Sub EnablePrinting(ByVal Enable As Boolean)
@@ -322,7 +318,6 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim excDescript As Exception
         ' A file left open from an earlier choice is closed before a new one is picked.
         If WaveReader.IsOpen Then
             WaveReader.CloseFile()
@@ -350,7 +345,7 @@ Partial Public Class Form1
                         ' Only the header is read here, and the file is closed again straight
                         ' away.
                         .CloseFile()
-                    Catch excDescript
+                    Catch ex As Exception
 
                         MessageBox.Show("Audio test file can not be opened.", "Open File Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         ' No automatic start on a file that can't be opened.

@@ -416,11 +416,11 @@ Partial Public Class Form1
         Dim YMax As Double
 
         YMax = FindMax(Trace.YArray)
-        With CType(WaveformGraph1, XYGraph)
-            CType(.XAxes(0), XAxis).Range =
+        With WaveformGraph1
+            .XAxes(0).Range =
                 New Range(0, Trace.XArray(Trace.XArray.Length - 1))
             ' Leaves 2% headroom above the peak.
-            CType(.YAxes(0), YAxis).Range = New Range(0, 1.02 * YMax)
+            .YAxes(0).Range = New Range(0, 1.02 * YMax)
         End With
         ' PlotY takes evenly spaced X: start X(0), step X(1) - X(0), so the curve needs at least
         ' two points.
@@ -434,8 +434,8 @@ Partial Public Class Form1
 
         ZMax = FindMax(Plot)
         Application.DoEvents()
-        CType(IntensityGraph1.Plots(0).ColorScale, Scale).Range = New Range(0, 1.02 * ZMax)
-        CType(IntensityGraph1.XAxes(0), IntensityAxis).Range = New Range(0, XAxisMax)
+        IntensityGraph1.Plots(0).ColorScale.Range = New Range(0, 1.02 * ZMax)
+        IntensityGraph1.XAxes(0).Range = New Range(0, XAxisMax)
         ' The X step puts the last column on XAxisMax; e.g. an upper bound of 100 with XAxisMax 10
         ' gives a step of 0.1. Rows are placed at 0.5, 1.5, 2.5 and so on.
         IntensityGraph1.Plots(0).Plot(Plot, 0, XAxisMax / Plot.GetUpperBound(0), 0.5, 1)
@@ -575,7 +575,7 @@ Partial Public Class Form1
             Try
                 WaveReader.OpenFile(FileName)
                 m_fileLength = WaveReader.Header.DurationInSeconds
-                m_sampleRateFilterBank = CType(WaveReader.Header.SamplesPerSecond, Int32)
+                m_sampleRateFilterBank = WaveReader.Header.SamplesPerSecond
                 comboBox_blockSize.SelectedIndex = 2
                 Application.DoEvents()
 
@@ -655,11 +655,11 @@ Partial Public Class Form1
                             ' Block starts advance by the filter-bank block size; a short final
                             ' block holds n Mod blockSize samples, e.g. 100000 samples in blocks
                             ' of 48000 give 48000, 48000 and 4000.
-                            For i = 0 To CType(m_samplesInWavFile, Int32) - 1 Step m_blockSizeFilterBank
+                            For i = 0 To m_samplesInWavFile - 1 Step m_blockSizeFilterBank
                                 m_numberOfSamples = m_blockSizeFilterBank
 
-                                If (CType(m_samplesInWavFile, Int32) - i) < m_blockSizeFilterBank Then
-                                    m_numberOfSamples = CType(m_samplesInWavFile, Int32) Mod m_blockSizeFilterBank
+                                If (m_samplesInWavFile - i) < m_blockSizeFilterBank Then
+                                    m_numberOfSamples = m_samplesInWavFile Mod m_blockSizeFilterBank
                                 End If
 
                                 ' For a short block only the leading entries are refreshed; the

@@ -63,7 +63,6 @@ Partial Public Class Form1
                     curvesone.XArray = xAxis
                     curvesone.YArray = yAxis_sone
 
-                    factor = 1
                     ' The factor is the point count divided by 1024, so the count divided by the
                     ' rounded-up factor stays at or below 1024.
                     factor = ((UBound(curvesone.XArray) + 1) / (1024))
@@ -101,7 +100,6 @@ Partial Public Class Form1
                     curvephon.XArray = xAxis
                     curvephon.YArray = yAxis_phon
 
-                    factor = 1
                     factor = ((UBound(curvephon.XArray) + 1) / (1024))
 
                     If factor > 0 Then
@@ -153,7 +151,6 @@ Partial Public Class Form1
                     curvesone.XArray = xAxis
                     curvesone.YArray = yAxis_sone
 
-                    factor = 1
                     factor = ((UBound(curvesone.XArray) + 1) / (1024))
 
                     If factor > 0 Then
@@ -187,7 +184,6 @@ Partial Public Class Form1
                     curvephon.XArray = xAxis
                     curvephon.YArray = yAxis_phon
 
-                    factor = 1
                     factor = ((UBound(curvephon.XArray) + 1) / (1024))
 
                     If factor > 0 Then
@@ -234,10 +230,9 @@ Partial Public Class Form1
                 ' second index and the 21 bands are the first.
                 ReDim Preserve yAxisInside(20, index - 1)
 
-                Dim factor As Double = 1
                 ' Uses the allocated column count, not the filled one, so the factor can be one
                 ' step higher than the trimmed data needs.
-                factor = (m_ResultList.Count * m_blockSizeZwicker) / (1024)
+                Dim factor As Double = (m_ResultList.Count * m_blockSizeZwicker) / (1024)
                 If factor > 0 Then
                     If Convert.ToDouble(Convert.ToInt32(factor)) < factor Then factor = Convert.ToDouble(Convert.ToInt32(factor)) + 1
                     yAxisInside = CompressX(yAxisInside, Convert.ToInt32(factor))
@@ -271,8 +266,7 @@ Partial Public Class Form1
                 Next
                 ReDim Preserve yAxisInside(20, index - 1)
 
-                Dim factor As Double = 1
-                factor = (m_ResultList.Count * m_blockSizeZwicker) / (1024)
+                Dim factor As Double = (m_ResultList.Count * m_blockSizeZwicker) / (1024)
                 If factor > 0 Then
                     If Convert.ToDouble(Convert.ToInt32(factor)) < factor Then factor = Convert.ToDouble(Convert.ToInt32(factor)) + 1
                     yAxisInside = CompressX(yAxisInside, Convert.ToInt32(factor))

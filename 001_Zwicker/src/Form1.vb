@@ -279,9 +279,7 @@ Partial Public Class Form1
     End Property
 
     Private Function RangeFactor(ByVal Channel As Byte) As Single
-        Dim Feq_correction As Integer
         Dim Answer As String
-        Dim Voltage As Single
         Dim RF As Single = 1.0E+38
         Dim RangeValue As Single
         Dim UPVValue As Integer

@@ -134,7 +134,6 @@ Public Class WaveFileReader
         ' readheader sets the header information from the selected wav file and the binary reader position to the start of the data chunk
 
         Dim ByteArray(30) As Byte
-        Dim ByteVar As Byte                      ' Stores a byte variable
         Dim IntegerVar As Integer                ' New ints are added to the first 2 fields of the header
         Dim ShortIntegerVar As Int16             ' New int are added to all other header fields
         Dim StringVar As String                  ' New strings are added to the third and fourth field of the header
@@ -268,7 +267,6 @@ Public Class WaveFileReader
         End If
 
 
-        ByteVar = Nothing
         IntegerVar = Nothing
         ShortIntegerVar = Nothing
         StringVar = Nothing
@@ -278,10 +276,8 @@ Public Class WaveFileReader
     Private Function OpenNextDataChunk() As Boolean
         'assume that the binary reader is positioned at the start of a riff chunk, find the data chunk
 
-        Dim ByteVar As Byte                      ' Stores a byte variable
         Dim IntegerVar As Integer                ' New ints are added to the first 2 fields of the header
         Dim ChunkSize As Integer
-        Dim ShortIntegerVar As Int16             ' New int are added to all other header fields
         Dim StringVar As String                  ' New strings are added to the third and fourth field of the header
         Dim IsDataCheck As Boolean = False
 

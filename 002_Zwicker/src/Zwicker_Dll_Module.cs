@@ -40,7 +40,7 @@ namespace Zwicker
                 m_sampleDownFactor = _sampleRateFilterBank / _sampleRateZwicker;
                 // Output count per block is the block size divided by the rate ratio, truncated;
                 // e.g. 48000/2000 gives factor 24, so a 4800-sample block yields 200 values.
-                int numOfLoudnessValues = (int)((double)_blockSizeFilterBank / m_sampleDownFactor);
+                int numOfLoudnessValues = (int)(_blockSizeFilterBank / m_sampleDownFactor);
 
                 // The buffers of an earlier setup are released before new ones are allocated.
                 freeBuffers();
@@ -82,7 +82,7 @@ namespace Zwicker
                 int j;
                 // Uses the same truncated division as init_Zwicker, so a full block copies back
                 // exactly the allocated number of values.
-                for (i = 0; i < (int)((double)numberOfSamplesInBlock / m_sampleDownFactor); i++)
+                for (i = 0; i < (int)(numberOfSamplesInBlock / m_sampleDownFactor); i++)
                 {
                     resultStorageLoudness[i] = m_resultLoudness.ptrOnArray[i];
                     resultStorageVolumeLevel[i] = m_resultVolumeLevel.ptrOnArray[i];
