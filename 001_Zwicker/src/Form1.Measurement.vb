@@ -106,9 +106,9 @@ Partial Public Class Form1
         Dim ArrayOfValues(9) As Double
         Dim CalibrationOK As Boolean = False
         Dim CalibrationFile As String
-        Dim buf As Byte = 0
+        Dim Usage As Byte = 0
         Dim MeasuredValue As String
-        Dim Timeout As Boolean
+        Dim SelectiveMeasurement As Boolean
         Dim timenow As Int32
 
 
@@ -132,9 +132,9 @@ Partial Public Class Form1
 
             ' CheckBox5 decides both whether a calibration frequency is asked for and whether the
             ' analyzer is switched to fixed-frequency selective measurement.
-            Timeout = CheckBox5.Checked
+            SelectiveMeasurement = CheckBox5.Checked
 
-            If Timeout Then
+            If SelectiveMeasurement Then
                 Dim CalibrationFrequencyDlg As New ValueEntry
 
                 CalibrationFrequencyDlg.Text = "Calibration Frequency [Hz]"
@@ -177,7 +177,7 @@ Partial Public Class Form1
             If _BreakMeasurement Then EndMeasuring() : Exit Sub
             ClearErrorQueue()
 
-            If Timeout Then
+            If SelectiveMeasurement Then
                 UPVCommand("SENSe:FUNCtion RMSS")
                 If _BreakMeasurement Then EndMeasuring() : Exit Sub
                 UPVCommand("SENSe:BANDwidth:MODE PPCT3")
@@ -260,7 +260,7 @@ Partial Public Class Form1
                         FileOpen(4, CalibrationFile, OpenMode.Binary)
                         buffer = "RS_UPV_CL"
                         FilePut(4, buffer)
-                        FilePut(4, buf)
+                        FilePut(4, Usage)
                         FilePut(4, LevelAverage - CalibrationSPL)
                         FileClose(4)
 

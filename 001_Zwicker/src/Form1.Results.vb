@@ -305,8 +305,8 @@ Partial Public Class Form1
         End With
 
         ' Keeps the text after the last directory separator; a path without one is used whole.
-        Dim i() As String = m_sourcePath.Split(Path.DirectorySeparatorChar)
-        m_nameOfFile = i(i.Length - 1)
+        Dim PathParts() As String = m_sourcePath.Split(Path.DirectorySeparatorChar)
+        m_nameOfFile = PathParts(PathParts.Length - 1)
         m_sampleRateFilterBank = Convert.ToDouble(TextBox4.Text)
         m_fileLength = Convert.ToDouble(TextBox12.Text)
 
@@ -644,25 +644,25 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub PrintInMeasFile()
 
-        Dim ofn As SaveFileDialog
-        Dim HeightResolution As Double = 0.002
-        Dim clim As Integer
+        Dim DataFileDlg As SaveFileDialog
+        Dim TimeStamp As Double = 0.002
+        Dim Band As Integer
         Dim TxtBuffer As String
 
         ' create File Dialog
-        ofn = SaveFileDialog1
+        DataFileDlg = SaveFileDialog1
 
-        With ofn
+        With DataFileDlg
             .Title = "Measurement Data File"
             .FileName = "LoudnessData"
             .Filter = "Tab Separated Text File (*.txt)|*.txt|Comma Separated File (*.csv)|*.csv"
             .InitialDirectory = SaveDirectory
         End With
 
-        If ofn.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Dim fname As String = ofn.FileName
+        If DataFileDlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            Dim fname As String = DataFileDlg.FileName
             ' Remembered as the starting folder for the next save dialog.
-            SaveDirectory = ofn.FileName.Remove(ofn.FileName.LastIndexOf(Path.DirectorySeparatorChar))
+            SaveDirectory = DataFileDlg.FileName.Remove(DataFileDlg.FileName.LastIndexOf(Path.DirectorySeparatorChar))
 
             ' open file
             FileOpen(1, fname, OpenMode.Output)
@@ -670,7 +670,7 @@ Partial Public Class Form1
             Dim separator As String
             Dim NumberFormat As IFormatProvider = Globalization.CultureInfo.CurrentCulture
             ' FilterIndex counts from 1; the first filter is the tab-separated text file.
-            If ofn.FilterIndex = 1 Then
+            If DataFileDlg.FilterIndex = 1 Then
                 separator = vbTab
             Else
                 separator = ","
@@ -697,15 +697,15 @@ Partial Public Class Form1
 
                     ' Column order must follow the header: ResultVolume (phon) comes before Result
                     ' (sone).
-                    TxtBuffer = HeightResolution.ToString("0.000", NumberFormat) & separator & Result.ResultVolume(TimeInside).ToString("0.0000", NumberFormat) & separator & Result(TimeInside).ToString("0.0000", NumberFormat)
+                    TxtBuffer = TimeStamp.ToString("0.000", NumberFormat) & separator & Result.ResultVolume(TimeInside).ToString("0.0000", NumberFormat) & separator & Result(TimeInside).ToString("0.0000", NumberFormat)
 
                     If CheckBox1.Checked Then
                         ' This extra separator leaves an empty cell under the "Specific loudness
                         ' [sone/Bark]" header cell, so each band value lines up under its 0.5 to
                         ' 20.5 label.
                         TxtBuffer = TxtBuffer & separator
-                        For clim = 0 To 20 '0runtime
-                            TxtBuffer = TxtBuffer & separator & SpecificLoudness(clim, TimeInside).ToString("0.0000", NumberFormat)
+                        For Band = 0 To 20 '0runtime
+                            TxtBuffer = TxtBuffer & separator & SpecificLoudness(Band, TimeInside).ToString("0.0000", NumberFormat)
                         Next
                     End If
 
@@ -714,7 +714,7 @@ Partial Public Class Form1
 
                     ' The timestamp runs on across blocks, as on the chart, so the third row
                     ' written is 0.006.
-                    HeightResolution = HeightResolution + 0.002
+                    TimeStamp = TimeStamp + 0.002
                 Next
             Next
 
@@ -722,7 +722,7 @@ Partial Public Class Form1
 
         End If
 
-        ofn = Nothing
+        DataFileDlg = Nothing
 
     End Sub
 

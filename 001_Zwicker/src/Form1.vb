@@ -280,7 +280,7 @@ Partial Public Class Form1
 
     Private Function RangeFactor(ByVal Channel As Byte) As Single
         Dim Answer As String
-        Dim RF As Single = 1.0E+38
+        Dim RF As Single = NaN
         Dim RangeValue As Single
         Dim UPVValue As Integer
         Dim FilterCount As Integer = 0
@@ -347,7 +347,7 @@ Partial Public Class Form1
             ' (2^23-1)*2^8 = 2147483392; with four it is (2^27-1)*2^4 = 2147483632.
             UPVValue = CInt((2 ^ (23 + FilterCount) - 1) * 2 ^ (8 - FilterCount))
             ' The 2^FilterCount factor undoes the shift in UPVValue. If anything here throws, RF
-            ' keeps its 1.0E+38 start value, the same value as NaN.
+            ' keeps its start value NaN.
             RF = CSng((2 ^ FilterCount) * (6.1224 / CalRange(Channel)) / RangeValue / UPVValue)
         Catch ex As Exception
 
