@@ -2,7 +2,7 @@ Imports Microsoft.Win32
 Imports System.IO
 Imports System.Math
 
-Imports Zwicker_Wrapper
+Imports Zwicker
 Imports System.Threading
 
 Partial Public Class Form1
@@ -218,8 +218,8 @@ Partial Public Class Form1
                 Dim xOffset As Double = 0.002
                 For k As Integer = 1 To m_ResultList.Count
                     Dim SpecificLoudness As m_SpecificLoudness = m_SpecificList.Item(k)
-                    For j As Integer = 0 To SpecificLoudness.SpecificLoudness.GetUpperBound(1)  '0RunTime
-                        For i As Integer = 0 To SpecificLoudness.SpecificLoudness.GetUpperBound(0)  '0RunTime
+                    For j As Integer = 0 To SpecificLoudness.SpecificLoudness.GetUpperBound(1)
+                        For i As Integer = 0 To SpecificLoudness.SpecificLoudness.GetUpperBound(0)
                             yAxisInside(i, index) = SpecificLoudness.Item(i, j)
                         Next
                         xOffset += 0.002
@@ -256,8 +256,8 @@ Partial Public Class Form1
                 Dim xOffset As Double = 0.002
                 For k As Integer = 1 To m_ResultList.Count
                     Dim SpecificLoudness As m_SpecificLoudness = m_SpecificList.Item(k)
-                    For j As Integer = 0 To SpecificLoudness.SpecificLoudness.GetUpperBound(1)  '0RunTime
-                        For i As Integer = 0 To SpecificLoudness.SpecificLoudness.GetUpperBound(0)  '0RunTime
+                    For j As Integer = 0 To SpecificLoudness.SpecificLoudness.GetUpperBound(1)
+                        For i As Integer = 0 To SpecificLoudness.SpecificLoudness.GetUpperBound(0)
                             yAxisInside(i, index) = SpecificLoudness.Item(i, j)
                         Next
                         xOffset += 0.002
@@ -683,7 +683,7 @@ Partial Public Class Form1
             If CheckBox1.Checked Then
                 TxtBuffer = TxtBuffer & separator & "Specific loudness [sone/Bark]"
                 ' Labels 0.5 to 20.5, one for each band column written below.
-                For i As Integer = 1 To 21 '1runtime
+                For i As Integer = 1 To 21
                     TxtBuffer = TxtBuffer & separator & (i - 0.5).ToString(NumberFormat)
                 Next
             End If
@@ -704,7 +704,7 @@ Partial Public Class Form1
                         ' [sone/Bark]" header cell, so each band value lines up under its 0.5 to
                         ' 20.5 label.
                         TxtBuffer = TxtBuffer & separator
-                        For Band = 0 To 20 '0runtime
+                        For Band = 0 To 20
                             TxtBuffer = TxtBuffer & separator & SpecificLoudness(Band, TimeInside).ToString("0.0000", NumberFormat)
                         Next
                     End If

@@ -3,7 +3,6 @@ Imports System.Threading
 Imports Microsoft.Win32
 Imports System.Runtime.InteropServices
 
-Imports System.Reflection.Emit
 
 Imports NationalInstruments.UI
 Imports NationalInstruments.UI.WindowsForms

@@ -133,7 +133,6 @@ Public Class WaveFileReader
     Private Sub ReadHeader()
         ' readheader sets the header information from the selected wav file and the binary reader position to the start of the data chunk
 
-        Dim ByteArray(30) As Byte
         Dim IntegerVar As Integer                ' New ints are added to the first 2 fields of the header
         Dim ShortIntegerVar As Int16             ' New int are added to all other header fields
         Dim StringVar As String                  ' New strings are added to the third and fourth field of the header
